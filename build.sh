@@ -1,0 +1,11 @@
+#!/usr/bin/env bash
+# Builds every part (UAC.sln), and with "test" runs every test under Mono (and Xvfb for forms).
+# Usage: bash build.sh [test]
+set -euo pipefail
+cd "$(dirname "$0")"
+dotnet build UAC.sln -nologo -v q -clp:ErrorsOnly
+if [ "${1:-}" = "test" ]; then
+  runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
+  export MONO_IOMAP=all
+  xvfb-run -a mono "$runner" tests/bin/Debug/Tests.dll -noshadow -parallel none
+fi
