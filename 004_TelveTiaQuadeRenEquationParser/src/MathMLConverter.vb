@@ -17,6 +17,10 @@ Public Class MathMLRenderer
     ''' number token.
     ''' </summary>
     Public Culture As System.Globalization.CultureInfo = System.Globalization.CultureInfo.CurrentCulture
+    ''' <summary>
+    ''' Handed to the visitor that Render uses.
+    ''' </summary>
+    Public Settings As New MathMLSettings
 
 
     Public Function Render(ByVal e As Equation) As XmlDocument
@@ -28,6 +32,7 @@ Public Class MathMLRenderer
         ' characters would produce no output.
         BuildTokens(well, c)
         Dim v As New MathMLVisitor
+        v.Settings = Settings
         v.Convert(well)
         Return v.doc
     End Function

@@ -278,6 +278,8 @@ Public Class EquationReader
             Case &H8
                 Dim res As New EquationFontDef
                 res.id = s.ReadByte
+                ' The typeface is a signed byte, so &HFF is -1, which BuildTokens keys as 129.
+                If res.id > 127 Then res.id -= 256
                 res.attrs = s.ReadByte
 
                 Dim sb As New Text.StringBuilder
