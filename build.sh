@@ -4,8 +4,9 @@
 set -euo pipefail
 cd "$(dirname "$0")"
 dotnet build UAC.sln -nologo -v q -clp:ErrorsOnly
+gcc -shared -fPIC -O2 -o stubs/shell32/libshell32.so stubs/shell32/shell32.c -ldl
 if [ "${1:-}" = "test" ]; then
+  source stubs/env.sh
   runner="${NUGET_PACKAGES:-$HOME/.nuget/packages}/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe"
-  export MONO_IOMAP=all
   xvfb-run -a mono "$runner" tests/bin/Debug/Tests.dll -noshadow -parallel none
 fi

@@ -203,7 +203,9 @@ Public Class App
     End Sub
 
     Private Function IsFilesInClipboard()
-        Return Clipboard.GetDataObject.GetDataPresent(DataFormats.FileDrop, True)
+        ' Under Mono an empty clipboard gives no data object at all.
+        Dim data As IDataObject = Clipboard.GetDataObject
+        Return Not IsNothing(data) AndAlso data.GetDataPresent(DataFormats.FileDrop, True)
     End Function
 
     Private Sub PasteFromClipboard()
@@ -213,7 +215,7 @@ Public Class App
         AddFiles(data)
     End Sub
 
-    Private Sub MenuItem39_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem39.Click
+    Private Sub MenuItem39_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem39.Click, MenuItem40.Click
         PasteFromClipboard()
     End Sub
 
@@ -344,7 +346,7 @@ Public Class App
             If Not IsNothing(info) Then
                 ' The Register item is shown only when the plug-in's Params include the Register
                 ' flag.
-                MenuItem34.Visible = (info.Params And Telvetia.UAC.Plugin.RequestParams.Register) <> 0
+                MenuItem34.Visible = (info.Params And Telvetia.UAC.Plugin.PluginParameters.RegistrationRequires) <> 0
             End If
         End If
         RefreshTitle()
@@ -356,7 +358,7 @@ Public Class App
         Dim verbs As String = String.Empty
         If Not IsNothing(_workspace.PluginManager) Then
             Dim key As String = _workspace.PluginManager.GetInfo.Id
-            Dim op As Telvetia.UAC.Plugin.Options = _workspace.Item(key)
+            Dim op As Telvetia.UAC.Plugin.Options = _workspace.PluginOptions(key)
             If Not IsNothing(op) Then
                 ' Once registered, the item stays checked and disabled so registration cannot be
                 ' repeated.
@@ -365,7 +367,9 @@ Public Class App
                 verbs = op.GetDescription
             End If
         End If
-        ' An empty description shows the msgNoOptions placeholder instead of an empty list.
+        ' An empty description shows the msgNoOptions placeholder instead of an empty list. Mono
+        ' may draw the list while its items change, so drawing waits for UpdateItemsView.
+        VerbListBox1.BeginUpdate()
         If Not verbs = "" Then
             Dim s() As String
             s = verbs.Split(New Char() {ControlChars.CrLf})
@@ -376,6 +380,7 @@ Public Class App
             VerbListBox1.Items.Add(Messages.getString("msgNoOptions"))
         End If
         VerbListBox1.UpdateItemsView()
+        VerbListBox1.EndUpdate()
     End Sub
 
     'handle user selecting "verb" 
@@ -469,7 +474,7 @@ Public Class App
                 em.SetOptions(op, f.TextBox1.Text, f.CheckBox1.Checked)
 
                 _workspace.PluginManager = em
-                _workspace.Item(em.GetInfo.Id) = op
+                _workspace.PluginOptions(em.GetInfo.Id) = op
             Else
                 'internal plugin selected
                 _workspace.SetPluginById(pluginid)
@@ -551,6 +556,36 @@ Public Class App
             End While
             ProcessFiles(l.ToArray(GetType(String)))
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Runs the workspace's plug-in on files while the progress window shows on its own thread.
+    ''' </summary>
+    Private Sub ProcessFiles(ByVal files As String())
+        _ProgressForm = New ProgressForm.ProgressFormThread
+        _ProgressForm.f = New ProgressForm
+        _ProgressForm.f.ProgressBar1.Maximum = files.Length
+        _ProgressFormThread = New Threading.Thread(AddressOf _ProgressForm.ShowForm)
+        _ProgressFormThread.SetApartmentState(Threading.ApartmentState.STA)
+        _ProgressFormThread.Start()
+        _LastProcessedFile = String.Empty
+        Try
+            _workspace.ProcessFiles(files)
+        Catch ex As Exception
+            ShowPluginError(ex)
+        End Try
+        ' The window may not have a handle yet; then its thread is waited for until it has one.
+        Do While _ProgressFormThread.IsAlive AndAlso Not _ProgressForm.f.IsHandleCreated
+            Threading.Thread.Sleep(10)
+        Loop
+        If _ProgressFormThread.IsAlive Then
+            Try
+                _ProgressForm.f.Invoke(New MethodInvoker(AddressOf _ProgressForm.f.Close))
+            Catch ex As InvalidOperationException
+                ' Closed by the user in the meantime.
+            End Try
+        End If
+        RefreshWorkspace()
     End Sub
 
     Private Sub MenuItem15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MenuItem15.Click
