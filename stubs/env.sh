@@ -1,11 +1,15 @@
 # Sourced by build.sh and uac.sh: the environment the programs run in here, under Mono.
 # The registry is kept in .registry (MONO_REGISTRY_PATH), filled by the installer stand-in;
-# libshell32.so (the shell icon stand-in) is found through LD_LIBRARY_PATH.
+# libshell32.so (the shell icon stand-in) is found through LD_LIBRARY_PATH; stubs/bin holds the
+# command interpreter (COMSPEC) and xdg-open stand-ins.
 top="$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)"
 export MONO_REGISTRY_PATH="$top/.registry"
 export MONO_IOMAP=all
 export LD_LIBRARY_PATH="$top/stubs/shell32${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
+export PATH="$top/stubs/bin:$PATH"
+export COMSPEC="$top/stubs/bin/cmd"
 UAC_BIN="$top/002_TelvetiaUACUI/src/bin/Debug"
 [ -f "$top/stubs/shell32/libshell32.so" ] || gcc -shared -fPIC -O2 -o "$top/stubs/shell32/libshell32.so" "$top/stubs/shell32/shell32.c" -ldl
 mono "$top/stubs/Installer/bin/Debug/Installer.exe" "$UAC_BIN" \
-  "UAC.Replace=$top/003_TelvetiaUACReplace/src/bin/Debug/Telvetia.UAC.Replace.dll" >/dev/null
+  "UAC.Replace=$top/003_TelvetiaUACReplace/src/bin/Debug/Telvetia.UAC.Replace.dll" \
+  "$top/stubs/InternetExplorer/bin/Debug/InternetExplorer.dll" >/dev/null
