@@ -12,4 +12,5 @@ UAC_BIN="$top/002_TelvetiaUACUI/src/bin/Debug"
 [ -f "$top/stubs/shell32/libshell32.so" ] || gcc -shared -fPIC -O2 -o "$top/stubs/shell32/libshell32.so" "$top/stubs/shell32/shell32.c" -ldl
 mono "$top/stubs/Installer/bin/Debug/Installer.exe" "$UAC_BIN" \
   "UAC.Replace=$top/003_TelvetiaUACReplace/src/bin/Debug/Telvetia.UAC.Replace.dll" \
-  "$top/stubs/InternetExplorer/bin/Debug/InternetExplorer.dll" >/dev/null
+  "UAC.Word2XML=$top/006_TelveTiaWord2XML/src/bin/Debug/TelveTiaWord2XML.exe" \
+  "$top/stubs/InternetExplorer/bin/Debug/InternetExplorer.dll" "$top/stubs/Word/bin/Debug/Word.dll" >/dev/null

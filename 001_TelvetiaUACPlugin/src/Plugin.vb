@@ -91,9 +91,14 @@ Public Class FolderSelector
     Public Sub New()
     End Sub
 
+    ''' <summary>
+    ''' Returns the folder chosen, or f when the dialog is cancelled. The folder dialog is used
+    ''' directly, since Mono's FolderNameEditor has no browser.
+    ''' </summary>
     Public Shared Function Show(f As String) As String
-        Dim d As New System.Windows.Forms.Design.FolderNameEditor()
-        Return CStr(d.EditValue(DirectCast(New System.ComponentModel.Design.ServiceContainer(), IServiceProvider), f))
+        Dim d As New System.Windows.Forms.FolderBrowserDialog With {.SelectedPath = f}
+        If d.ShowDialog() = System.Windows.Forms.DialogResult.OK Then Return d.SelectedPath
+        Return f
     End Function
 End Class
 
@@ -295,4 +300,8 @@ Public Enum PluginParameters
     ''' Plug-in wasn't being called by UAC if present.
     ''' </summary>
     LogAsResult = 4
+    ''' <summary>
+    ''' Plug-in has options of its own.
+    ''' </summary>
+    Options = 8
 End Enum
