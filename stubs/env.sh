@@ -9,6 +9,9 @@ export LD_LIBRARY_PATH="$top/stubs/shell32${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 export PATH="$top/stubs/bin:$PATH"
 export COMSPEC="$top/stubs/bin/cmd"
 UAC_BIN="$top/002_TelvetiaUACUI/src/bin/Debug"
+# UAC.AppStart runs "<bin>\UniversalConsole.exe"; Mono takes the folder before the backslash as the
+# program's own, so the console's assemblies are also found through MONO_PATH.
+export MONO_PATH="$UAC_BIN${MONO_PATH:+:$MONO_PATH}"
 [ -f "$top/stubs/shell32/libshell32.so" ] || gcc -shared -fPIC -O2 -o "$top/stubs/shell32/libshell32.so" "$top/stubs/shell32/shell32.c" -ldl
 mono "$top/stubs/Installer/bin/Debug/Installer.exe" "$UAC_BIN" \
   "UAC.Replace=$top/003_TelvetiaUACReplace/src/bin/Debug/Telvetia.UAC.Replace.dll" \

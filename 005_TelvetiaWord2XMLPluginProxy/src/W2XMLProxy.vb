@@ -164,7 +164,7 @@ Public Class W2XmlProxy
 
         Dim pluginType As System.Type
 
-        pluginType = asm.GetType("Telvetia.Word2XML.WordXMLPluginManager")
+        pluginType = asm.GetType("TelveTia.Word2XML.WordXMLPluginManager")
 
         Dim cinfo As ConstructorInfo
 
