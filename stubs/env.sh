@@ -1,13 +1,13 @@
 # Sourced by build.sh and uac.sh: the environment the programs run in here, under Mono.
 # The registry is kept in .registry (MONO_REGISTRY_PATH), filled by the installer stand-in;
-# libshell32.so (the shell icon stand-in) is found through LD_LIBRARY_PATH; stubs/bin holds the
+# libshell32.so (the shell icon stand-in) is found through LD_LIBRARY_PATH; stubs/path holds the
 # command interpreter (COMSPEC) and xdg-open stand-ins.
 top="$(cd "$(dirname "${BASH_SOURCE[0]}")/.." && pwd)"
 export MONO_REGISTRY_PATH="$top/.registry"
 export MONO_IOMAP=all
 export LD_LIBRARY_PATH="$top/stubs/shell32${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
-export PATH="$top/stubs/bin:$PATH"
-export COMSPEC="$top/stubs/bin/cmd"
+export PATH="$top/stubs/path:$PATH"
+export COMSPEC="$top/stubs/path/cmd"
 UAC_BIN="$top/002_TelvetiaUACUI/src/bin/Debug"
 # UAC.AppStart runs "<bin>\UniversalConsole.exe"; Mono takes the folder before the backslash as the
 # program's own, so the console's assemblies are also found through MONO_PATH.
