@@ -12,7 +12,6 @@ UAC_BIN="$top/002_TelvetiaUACUI/src/bin/Debug"
 # UAC.AppStart runs "<bin>\UniversalConsole.exe"; Mono takes the folder before the backslash as the
 # program's own, so the console's assemblies are also found through MONO_PATH.
 export MONO_PATH="$UAC_BIN${MONO_PATH:+:$MONO_PATH}"
-[ -f "$top/stubs/shell32/libshell32.so" ] || gcc -shared -fPIC -O2 -o "$top/stubs/shell32/libshell32.so" "$top/stubs/shell32/shell32.c" -ldl
 mono "$top/stubs/Installer/bin/Debug/Installer.exe" "$UAC_BIN" \
   "UAC.Replace=$top/003_TelvetiaUACReplace/src/bin/Debug/Telvetia.UAC.Replace.dll" \
   "UAC.Word2XML=$top/006_TelveTiaWord2XML/src/bin/Debug/TelveTiaWord2XML.exe" \

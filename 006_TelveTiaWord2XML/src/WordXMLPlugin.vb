@@ -147,8 +147,7 @@ Public Class WordXMLPlugin
                     Dim value As String = HtmlAgilityPack.HtmlEntity.DeEntitize(a.Value)
                     If ac > 0 Then
                         Dim ap As String = aname.Substring(0, ac)
-                        e.SetAttribute(XmlConvert.EncodeLocalName(aname.Substring(ac + 1)), NamespaceOf(ap, node), value)
-                        e.Attributes(e.Attributes.Count - 1).Prefix = XmlConvert.EncodeLocalName(ap)
+                        e.SetAttributeNode(doc.CreateAttribute(XmlConvert.EncodeLocalName(ap), XmlConvert.EncodeLocalName(aname.Substring(ac + 1)), NamespaceOf(ap, node))).Value = value
                     Else
                         e.SetAttribute(XmlConvert.EncodeLocalName(If(prefix = "", aname.ToLower(), aname)), value)
                     End If
@@ -257,8 +256,13 @@ Public Class WordXMLPlugin
                           Path.Combine(folder, Uri.UnescapeDataString(link.GetAttribute("href"))))
         End Sub
 
+        ''' <summary>Takes a node, or an attribute, out of the document.</summary>
         Private Shared Sub Remove(ByVal n As XmlNode)
-            If Not IsNothing(n.ParentNode) Then n.ParentNode.RemoveChild(n)
+            If TypeOf n Is XmlAttribute Then
+                CType(n, XmlAttribute).OwnerElement.RemoveAttributeNode(CType(n, XmlAttribute))
+            ElseIf Not IsNothing(n.ParentNode) Then
+                n.ParentNode.RemoveChild(n)
+            End If
         End Sub
 
         Private Shared Sub Unwrap(ByVal e As XmlNode)
@@ -286,11 +290,11 @@ Public Class WordXMLPlugin
             Dim d As WordXMLOptionsData = _Data
             If d.RemoveStyle Then
                 Nodes("//h:style").ForEach(AddressOf Remove)
-                Nodes("//@style").ForEach(Sub(a) CType(a, XmlAttribute).OwnerElement.RemoveAttributeNode(CType(a, XmlAttribute)))
+                Nodes("//@style").ForEach(AddressOf Remove)
             End If
             If d.RemoveScript Then
                 Nodes("//h:script").ForEach(AddressOf Remove)
-                Nodes("//@*[starts-with(local-name(),'on')]").ForEach(Sub(a) CType(a, XmlAttribute).OwnerElement.RemoveAttributeNode(CType(a, XmlAttribute)))
+                Nodes("//@*[starts-with(local-name(),'on')]").ForEach(AddressOf Remove)
             End If
             If d.RemoveOTags Then Nodes("//o:*[not(ancestor-or-self::o:DocumentProperties)]").ForEach(AddressOf Remove)
             If d.RemoveVTags Then Nodes("//v:*").ForEach(AddressOf Remove)
