@@ -120,4 +120,44 @@ Public Class EquationTests
         Assert.Equal(expected, Render(3, code, param1, 0, 1, 2, 131, AscW("f"), 0, 0,
                                       1, 2, 131, AscW("a"), 0, 0, 1, 2, 131, AscW("b"), 0, 0, 0))
     End Sub
+
+    <Theory>
+    <InlineData(&H81, 1, 2, 2, "<mtable rowalign=""top top"" columnalign=""left left"" rowlines=""none"" columnlines=""none"" frame=""solid"">")>
+    <InlineData(3, &H83, 1, 2, "<mtable rowalign=""bottom"" columnalign=""right right"" columnlines=""none"" frame=""solid"">")>
+    <InlineData(2, 2, 2, 1, "<mtable rowalign=""baseline baseline"" columnalign=""center"" rowlines=""none"" frame=""solid"">")>
+    Public Sub MatrixAlignmentsFlagsAndOneRowOrColumnFrames(align As Integer, valign As Integer, rows As Integer, cols As Integer, expected As String)
+        ' The top border is solid, so the matrix has a frame.
+        Dim records As New List(Of Integer)({1, 5, 0, align, valign, rows, cols, 1, 0})
+        For i As Integer = 1 To rows * cols
+            records.AddRange({1, 0})
+        Next
+        records.AddRange({0, 0, 0})
+        Dim eq As Equation = New EquationReader().Parse(Stream(3, records.ToArray()))
+        Dim m As EquationMatrix = CType(CType(eq.SubItems(0), EquationRow).SubItems(0), EquationMatrix)
+        Assert.Equal(align > &H7F, m.EqualRows)
+        Assert.Equal(valign > &H7F, m.EqualCols)
+        Assert.StartsWith(expected, Inner(New MathMLRenderer().Render(eq)).Replace("<mrow>", ""))
+    End Sub
+
+    <Fact>
+    Public Sub EmbellishmentsAttachToTheIdentifierOrAnEmptySpace()
+        Assert.Equal("<mover accent=""true""><mspace /><mo>→</mo></mover>", Render(6, 11, 0, 0))
+        Assert.Equal("<mi>x" & ChrW(&H307) & "</mi>", Render(2, 131, AscW("x"), 0, 6, 2, 0, 0))
+    End Sub
+
+    <Theory>
+    <InlineData(1, "[", ",", "<mo fence=""true"">[</mo><mi>a</mi><mo separator=""true"">,</mo><mi>b</mi>")>
+    <InlineData(2, ",", "]", "<mi>a</mi><mo separator=""true"">,</mo><mi>b</mi><mo fence=""true"">]</mo>")>
+    Public Sub ComplexFenceWithOneSideKeepsBothBodies(param1 As Integer, glyph1 As String, glyph2 As String, expected As String)
+        Assert.Equal(expected, Render(3, 45, param1, 0, 1, 2, 131, AscW("a"), 0, 0, 1, 2, 131, AscW("b"), 0, 0,
+                                      2, 134, AscW(glyph1), 0, 2, 134, AscW(glyph2), 0, 0))
+    End Sub
+
+    <Theory>
+    <InlineData(30)>
+    <InlineData(31)>
+    Public Sub SumWithoutLimitsKeepsItsOperator(code As Integer)
+        Assert.Equal("<mo mathsize=""big"">∑</mo><mi>f</mi>", Render(3, code, 2, 0, 1, 2, 131, AscW("f"), 0, 0,
+                     1, 2, 131, AscW("a"), 0, 0, 1, 2, 131, AscW("b"), 0, 0, 2, 134, &H11, &H22, 0))
+    End Sub
 End Class

@@ -9,8 +9,8 @@ Friend Class MathMLPostfix
     ''' prepended; "-" and "/" become a strike; anything else becomes an accent. Both tables must
     ''' keep the same length, because the bound is checked against _suf only.
     ''' </summary>
-    Private Shared _suf As String() = New String() {Nothing, Nothing, "Ṡ", _
-            "S̈", "S⃛", "Sˊ", "S˟", "P‵", "S̃", "Ŝ", "S̸", "→", "←", "↔", "⇀", "↼", "S̶", "S̄", "S'''", "S̑", "S̆", Nothing, Nothing, Nothing}
+    Private Shared _suf As String() = New String() {Nothing, Nothing, "Ṡ", _
+            "S̈", "S⃛", "Sˊ", "S˟", "P‵", "S̃", "Ŝ", "S̸", "→", "←", "↔", "⇀", "↼", "S̶", "S̄", "S'''", "S̑", "S̆", Nothing, Nothing, Nothing}
     Private Shared _suf2 As String() = New String() {Nothing, Nothing, ".", ".." _
             , "…", "S'", "S''", "P`", "~", "^", "/", "→", "←", "↔", "⇀", "↼", "-", "_", "S'''", "∩", "∪", Nothing, Nothing, Nothing}
 
@@ -52,7 +52,9 @@ Friend Class MathMLPostfix
                         Dim er As XmlElement = parent.OwnerDocument.CreateElement("mover", Constants.MathMLNS)
                         er.SetAttribute("accent", "true")
                         If tar.InnerText = "" Then
-                            parent.ReplaceChild(er, tar)
+                            ' An empty target, such as the new mspace, is the base that carries the accent.
+                            er.AppendChild(parent.ReplaceChild(er, tar))
+                            er.AppendChild(parent.OwnerDocument.CreateElement("mo", Constants.MathMLNS)).InnerText = s
                         Else
                             Dim r As XmlElement = CType(parent.ReplaceChild(er, tar), XmlElement)
                             er.AppendChild(r)

@@ -56,7 +56,7 @@ Friend Class MathMLTable
         Dim temp As New System.Text.StringBuilder
 
         'handle rowalign
-        If totalBaseline = "baseline" AndAlso c.Rows > 0 Then
+        If totalBaseline <> "" AndAlso c.Rows > 0 Then
             temp.Length = 0
             For i As Integer = 0 To c.Rows - 1
                 temp.Append(" "c).Append(totalBaseline)
@@ -64,7 +64,7 @@ Friend Class MathMLTable
             tbl.SetAttribute("rowalign", temp.ToString(1, temp.Length - 1))
         End If
         'handle colalign
-        If totalColAlign = "center" Then
+        If totalColAlign <> "" Then
             temp.Length = 0
             For j As Integer = 0 To c.Cols - 1
                 temp.Append(" "c).Append(totalColAlign)
@@ -100,7 +100,7 @@ Friend Class MathMLTable
                         temp.Append("dashed")
                 End Select
             Next
-            tbl.SetAttribute("rowlines", temp.ToString(1, temp.Length - 1))
+            If temp.Length > 0 Then tbl.SetAttribute("rowlines", temp.ToString(1, temp.Length - 1))
             temp.Length = 0
             'handle columnlines
             For n As Integer = 1 To c.Cols - 1
@@ -114,7 +114,7 @@ Friend Class MathMLTable
                         temp.Append("dashed")
                 End Select
             Next
-            tbl.SetAttribute("columnlines", temp.ToString(1, temp.Length - 1))
+            If temp.Length > 0 Then tbl.SetAttribute("columnlines", temp.ToString(1, temp.Length - 1))
             ' The frame style is taken from the top border only.
             Select Case c.RowBorders(0)
                 Case BorderType.Solid

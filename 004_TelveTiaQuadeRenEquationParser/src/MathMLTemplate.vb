@@ -203,6 +203,8 @@ Friend Class MathMLTemplate
                     v.ProceedChild(t.SubItems(1), up)
                     v.ProceedChild(t.SubItems(2), up)
                     result.AppendChild(up)
+                Case Else ' no limits
+                    result.AppendChild(sym)
             End Select
         End If
 
@@ -710,16 +712,16 @@ Friend Class MathMLTemplate
                 mo.SetAttribute("fence", "true")
                 mo.InnerText = left
                 mrow.AppendChild(mo)
-                v.ProceedChild(t.SubItems(0), mrow)
             End If
+            v.ProceedChild(t.SubItems(0), mrow)
 
             mo = parent.OwnerDocument.CreateElement("mo", "http://www.w3.org/1998/Math/MathML")
             mo.SetAttribute("separator", "true")
             mo.InnerText = sep
             mrow.AppendChild(mo)
 
+            v.ProceedChild(t.SubItems(1), mrow)
             If right <> "" Then
-                v.ProceedChild(t.SubItems(1), mrow)
                 mo = parent.OwnerDocument.CreateElement("mo", "http://www.w3.org/1998/Math/MathML")
                 mo.SetAttribute("fence", "true")
                 mo.InnerText = right

@@ -233,12 +233,11 @@ Public Class EquationReader
                 res.Param1 = CByte(s.ReadByte)
                 Dim ab As Byte = CByte(s.ReadByte)
                 res.Align = CType(ab And &H7F, AlignType)
-                ' Only the low seven bits hold the alignment; the flag comes from the whole
-                ' byte.
-                res.EqualRows = (ab < &H7F)
+                ' Only the low seven bits hold the alignment; the high bit is the flag.
+                res.EqualRows = (ab And &H80) <> 0
                 ab = CByte(s.ReadByte)
                 res.VAlign = CType(ab And &H7F, VAlignType)
-                res.EqualCols = (ab < &H7F)
+                res.EqualCols = (ab And &H80) <> 0
                 res.Rows = s.ReadByte()
                 res.Cols = s.ReadByte()
 
