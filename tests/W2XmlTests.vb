@@ -180,11 +180,11 @@ Public Class W2XmlTests
     Public Sub CdataAttributesBecomeCdataSections()
         Dim doc As New XmlDocument()
         doc.LoadXml("<r xmlns:w2x=""" & Namespaces.xmlns_ext & """><a w2x:cdata=""xml"">1<b>2</b></a>" &
-                    "<h w2x:cdata=""html""><p xmlns=""http://www.w3.org/1999/xhtml"">x<br/></p></h>" &
+                    "<h w2x:cdata=""html""><p class=""c"" xmlns=""http://www.w3.org/1999/xhtml"">x<br/></p></h>" &
                     "<t w2x:cdata=""text"">a<i>b<n w2x:cdata=""text"">c</n></i></t></r>")
         Assert.True(XmlPostProcess.RemoveCDATAAttrs(doc))
         Assert.Equal("<a><![CDATA[1<b>2</b>]]></a>", doc.SelectSingleNode("/r/a").OuterXml)
-        Assert.Equal("<p>x<br></p>", doc.SelectSingleNode("/r/h").FirstChild.Value.Trim())
+        Assert.Equal("<p class=""c"">x<br></p>", doc.SelectSingleNode("/r/h").FirstChild.Value.Trim())
         Assert.Equal("<t><![CDATA[a]]><i><![CDATA[b]]><n><![CDATA[c]]></n></i></t>", doc.SelectSingleNode("/r/t").OuterXml)
         Assert.False(XmlPostProcess.RemoveCDATAAttrs(doc))
     End Sub

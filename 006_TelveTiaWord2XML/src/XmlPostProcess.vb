@@ -121,7 +121,7 @@ Public Class XmlPostProcess
                     "<template match='*'>" + _
                     "<element name='{local-name(.)}'>" + _
                     "<copy-of select='@*' />" + _
-                    "<apply-templates select='node()|@*' />" + _
+                    "<apply-templates select='node()' />" + _
                     "</element>" + _
                     "</template>" + _
                 "</stylesheet>")
