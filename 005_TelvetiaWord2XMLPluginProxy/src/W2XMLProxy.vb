@@ -130,9 +130,12 @@ Public Class W2XmlProxy
             Dim writer As New StreamWriter( _
                        New IsolatedStorage.IsolatedStorageFileStream( _
                        configName, FileMode.Create, store))
-            writer.Write(buffer)
-
-            writer.Close()
+            Try
+                writer.Write(buffer)
+            Finally
+                writer.Close()
+                store.Close()
+            End Try
         End If
     End Sub
 
@@ -157,6 +160,7 @@ Public Class W2XmlProxy
 
         Dim pluginPath As String
         pluginPath = CStr(localKey.GetValue("UAC.Word2XML"))
+        localKey.Close()
 
         Dim asm As Assembly
 
@@ -179,9 +183,8 @@ Public Class W2XmlProxy
         ' plug-in defaults, with only a trace message.
         If IsNothing(opt) Then
             opt = mgr.CreateOptionsInstance
+            Dim storage As IsolatedStorage.IsolatedStorageFile = Nothing
             Try
-                Dim storage As IsolatedStorage.IsolatedStorageFile
-
                 storage = IsolatedStorage.IsolatedStorageFile.GetStore( _
                     IsolatedStorage.IsolatedStorageScope.User Or _
                     IsolatedStorage.IsolatedStorageScope.Assembly, _
@@ -193,13 +196,17 @@ Public Class W2XmlProxy
 
                 Dim buffer As String
 
-                buffer = reader.ReadToEnd
-
-                reader.Close()
+                Try
+                    buffer = reader.ReadToEnd
+                Finally
+                    reader.Close()
+                End Try
 
                 opt.FromXmlString(buffer)
             Catch ex As Exception
                 Trace.WriteLine("Caution : Option Not Found...possible invalid options")
+            Finally
+                If storage IsNot Nothing Then storage.Close()
             End Try
         End If
 
@@ -208,9 +215,11 @@ Public Class W2XmlProxy
 
     Public Sub SetOptionsFromXML(fragment As String)
         Try
-            ' This replaces the cached options without writing them to isolated storage.
-            opt = mgr.CreateOptionsInstance
-            opt.FromXmlString(fragment)
+            ' This replaces the cached options without writing them to isolated storage, and
+            ' only once the fragment has been read.
+            Dim fromFragment As Options = mgr.CreateOptionsInstance
+            fromFragment.FromXmlString(fragment)
+            opt = fromFragment
         Catch ex As Exception
             Throw New W2XmlProxyException("Impossible to set options", ex, String.Empty)
         End Try
