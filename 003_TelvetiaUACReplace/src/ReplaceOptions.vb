@@ -50,16 +50,20 @@ Public Class ReplaceOptions
         form.CheckBox2.Checked = _Data.BackupFiles
 
         ' Settings change only on OK; Cancel leaves them as they were.
-        If form.ShowDialog() = DialogResult.OK Then
-            _Data.Find = form.TextBox1.Text
-            _Data.Replace = form.TextBox2.Text
-            _Data.Mode = CType(form.ComboBox1.SelectedIndex, OptionsData.ReplaceMode)
-            _Data.IgnoreCase = form.CheckBox1.Checked
-            _Data.BackupFiles = form.CheckBox2.Checked
+        Try
+            If form.ShowDialog() = DialogResult.OK Then
+                _Data.Find = form.TextBox1.Text
+                _Data.Replace = form.TextBox2.Text
+                _Data.Mode = CType(form.ComboBox1.SelectedIndex, OptionsData.ReplaceMode)
+                _Data.IgnoreCase = form.CheckBox1.Checked
+                _Data.BackupFiles = form.CheckBox2.Checked
 
-            Return True
-        End If
-        Return False
+                Return True
+            End If
+            Return False
+        Finally
+            form.Dispose()
+        End Try
     End Function
 
     Public Overrides Function DoChangeAction(ByVal action As String) As Boolean
