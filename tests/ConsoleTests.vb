@@ -192,4 +192,24 @@ Public Class ConsoleTests
         Assert.Equal("", ws.LastLogFile)
         Assert.Contains("<h2 class=file>f2</h2>", File.ReadAllText(ws.LogFileName))
     End Sub
+
+    <Fact>
+    Public Sub FilesOverTwoGigabytesAreListedAndSortBySize()
+        Dim d As String = NewFolder()
+        Dim big As String = Path.Combine(d, "big.bin")
+        Using fs As New FileStream(big, FileMode.Create)
+            fs.SetLength(3L << 30)
+        End Using
+        Try
+            Using app As New App()
+                app.Show()
+                GetType(App).GetMethod("AddFiles", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(app, {New String() {big, WriteFile(d, "small.txt", "x")}})
+                GetType(App).GetMethod("ListView1_ColumnClick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(app, {Nothing, New Windows.Forms.ColumnClickEventArgs(1)})
+                Assert.Equal("small.txt", app.ListView1.Items(0).Text)
+                Assert.Equal(CStr(3L << 30), app.ListView1.Items(1).SubItems(1).Text)
+            End Using
+        Finally
+            File.Delete(big)
+        End Try
+    End Sub
 End Class

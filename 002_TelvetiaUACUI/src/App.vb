@@ -125,6 +125,8 @@ Public Class App
             If index < 0 Then
                 AddFileDetails(file)
                 _workspace.Files.Add(file)
+                ' Inserted at Not index, list stays sorted and a later copy in this batch is found.
+                list.Insert(Not index, file)
             Else
                 errList.Add(file)
             End If
@@ -224,7 +226,7 @@ Public Class App
         Public Name As String
         Public DirectoryName As String
         Public ShellIcon As Icon
-        Public Size As Integer
+        Public Size As Long
         Public Modified As DateTime
         Public IsExists As Boolean
         Public IsValid As Boolean
@@ -243,7 +245,7 @@ Public Class App
                 ' modified. Name and location compare ignoring case.
                 Select Case ColumnNo
                     Case 1
-                        xr = xd.Size - yd.Size
+                        xr = xd.Size.CompareTo(yd.Size)
                     Case 2
                         xr = String.Compare(xd.DirectoryName, yd.DirectoryName, True)
                     Case 3
@@ -372,7 +374,7 @@ Public Class App
         VerbListBox1.BeginUpdate()
         If Not verbs = "" Then
             Dim s() As String
-            s = verbs.Split(New Char() {ControlChars.CrLf})
+            s = verbs.Split(New String() {ControlChars.CrLf, ControlChars.Cr}, StringSplitOptions.None)
             VerbListBox1.Items.Clear()
             VerbListBox1.Items.AddRange(s)
         Else
@@ -482,6 +484,7 @@ Public Class App
             _workspace.Modified = True
             RefreshWorkspace()
         End If
+        f.Dispose()
         ' Runs even when the dialog is cancelled, to keep the plug-in menu in step with the
         ' workspace.
         PluginSelected = Not IsNothing(_workspace.PluginManager)

@@ -62,13 +62,17 @@ Partial Public Class ExternalCommand
             dlg.TextBox1.Text = cmd
             dlg.CheckBox1.Checked = capturelog
             ' On Cancel the options stay unchanged and False is returned.
-            If dlg.ShowDialog() = DialogResult.OK Then
-                ' Return checked results
-                cmd = dlg.TextBox1.Text
-                capturelog = dlg.CheckBox1.Checked
-                Return True
-            End If
-            Return False
+            Try
+                If dlg.ShowDialog() = DialogResult.OK Then
+                    ' Return checked results
+                    cmd = dlg.TextBox1.Text
+                    capturelog = dlg.CheckBox1.Checked
+                    Return True
+                End If
+                Return False
+            Finally
+                dlg.Dispose()
+            End Try
         End Function
 
 

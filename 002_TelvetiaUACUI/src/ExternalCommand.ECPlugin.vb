@@ -64,6 +64,8 @@ Partial Public Class ExternalCommand
                 errors = reader1.result
             Catch ex As Exception
                 Throw ex
+            Finally
+                proc.Close()
             End Try
 
         End Sub

@@ -36,8 +36,10 @@ Public Class IconHelper
         Dim fi As New SHFILEINFO
         Dim i As Integer
 
-        ' Asks the shell for the small icon. The return value is not checked.
+        ' Asks the shell for the small icon. A path the shell cannot query gets no handle, and
+        ' then the no-file icon.
         i = Win32.SHGetFileInfo(file, 0, fi, Marshal.SizeOf(fi), Win32.SHGFI_ICON Or Win32.SHGFI_SMALLICON)
+        If fi.hIcon = IntPtr.Zero Then Return GetNoFileIcon()
         Return System.Drawing.Icon.FromHandle(fi.hIcon)
     End Function
 

@@ -119,6 +119,7 @@ Public Class VerbListBox
             p.Width = CInt(GetImageGraphics.MeasureString(p.Text, NowFont).Width)
             l.Add(p)
         End Try
+        NowFont.Dispose()
 
         ' The typed overload returns a VerbPart array, which the casts in OnDrawItem and
         ' OnMouseMove rely on.
@@ -170,12 +171,14 @@ Public Class VerbListBox
                 Dim LinkFont As Drawing.Font = New Drawing.Font(NowFont, FontStyle.Underline)
 
                 e.Graphics.DrawString(p.Text, LinkFont, Brushes.Blue, x, e.Bounds.Y)
+                LinkFont.Dispose()
             End If
 
             x += p.Width
             i += 1
 
         End While
+        NowFont.Dispose()
 
     End Sub
 
