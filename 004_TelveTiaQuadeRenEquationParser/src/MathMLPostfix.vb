@@ -51,16 +51,11 @@ Friend Class MathMLPostfix
                     Else
                         Dim er As XmlElement = parent.OwnerDocument.CreateElement("mover", Constants.MathMLNS)
                         er.SetAttribute("accent", "true")
-                        If tar.InnerText = "" Then
-                            ' An empty target, such as the new mspace, is the base that carries the accent.
-                            er.AppendChild(parent.ReplaceChild(er, tar))
-                            er.AppendChild(parent.OwnerDocument.CreateElement("mo", Constants.MathMLNS)).InnerText = s
-                        Else
-                            Dim r As XmlElement = CType(parent.ReplaceChild(er, tar), XmlElement)
-                            er.AppendChild(r)
-                            ' mover children must be in the order base, then accent.
-                            er.AppendChild(parent.OwnerDocument.CreateElement("mo", Constants.MathMLNS)).InnerText = s
-                        End If
+                        ' The target, even the new empty mspace, is the base that carries the accent.
+                        Dim r As XmlElement = CType(parent.ReplaceChild(er, tar), XmlElement)
+                        er.AppendChild(r)
+                        ' mover children must be in the order base, then accent.
+                        er.AppendChild(parent.OwnerDocument.CreateElement("mo", Constants.MathMLNS)).InnerText = s
                     End If
                 End If
             End If
