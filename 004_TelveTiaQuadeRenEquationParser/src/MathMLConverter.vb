@@ -26,14 +26,14 @@ Public Class MathMLRenderer
     Public Function Render(ByVal e As Equation) As XmlDocument
         ' BuildTokens removes and inserts sub-items, so it runs on the result of Clone, not on e
         ' itself.
-        Dim well As Equation = CType(e.Clone(), Equation)
+        Dim copy As Equation = CType(e.Clone(), Equation)
         Dim c As New StyleAndSizeContext
         ' Must run before conversion: ProceedChild has no branch for EquationChar, so untokenised
         ' characters would produce no output.
-        BuildTokens(well, c)
+        BuildTokens(copy, c)
         Dim v As New MathMLVisitor
         v.Settings = Settings
-        v.Convert(well)
+        v.Convert(copy)
         Return v.doc
     End Function
 
@@ -65,7 +65,7 @@ Public Class MathMLRenderer
                     t.Parent = item
                     t.Size = c.CurrentSize
                     ' Every token of the run takes the style of the run's first character.
-                    t.Style = CType(c.RegistredStyles.Item(ec.Type), StyleStructure)
+                    t.Style = CType(c.RegisteredStyles.Item(ec.Type), StyleStructure)
                     If tk(j) = MathTokenType.Space Then
                         'no need for spaces
                         item.SubItems.RemoveAt(i)
@@ -79,7 +79,7 @@ Public Class MathMLRenderer
                             t.SubItems.Add(ch)
                             ch.Parent = t
                             Dim xx As StyleStructure = _
-                            CType(c.RegistredStyles(CInt(ch.Type)), StyleStructure)
+                            CType(c.RegisteredStyles(CInt(ch.Type)), StyleStructure)
                             ' Characters in a symbol style are mapped to Unicode; an unregistered
                             ' type gives Nothing here and the symbol is used as is.
                             If Not xx Is Nothing AndAlso xx.IsSymbol Then
@@ -99,7 +99,7 @@ Public Class MathMLRenderer
                     Dim fdef As EquationFontDef = CType(tmp, EquationFontDef)
                     Dim st As New StyleStructure(fdef.Name, CType(fdef.attrs, StyleStructure.FontAttributes))
                     ' Key is 128 - id, e.g. an id of -1 replaces key 129, the default text style.
-                    c.RegistredStyles(128 - fdef.id) = st
+                    c.RegisteredStyles(128 - fdef.id) = st
                     fdef = Nothing
                     ' i is not advanced because the next item shifts into position i.
                     item.SubItems.RemoveAt(i)
@@ -107,7 +107,7 @@ Public Class MathMLRenderer
                     If TypeOf tmp Is EquationFontSize Then
                         Dim sdef As EquationFontSize = CType(tmp, EquationFontSize)
                         ' Size is held in 1/32 units, e.g. 384 becomes 12.0.
-                        Dim sz As New SizeStructure(CType(sdef.Size / 32.0R, Single))
+                        Dim sz As New SizeStructure(CType(sdef.Size / SizeStructure.UNITSPERPOINT, Single))
                         c.CurrentSize = sz
                         sdef = Nothing
                         item.SubItems.RemoveAt(i)
@@ -116,7 +116,7 @@ Public Class MathMLRenderer
                             Dim sz As EquationSize = CType(tmp, EquationSize)
                             ' Codes 10 to 14 are registered by default; an unknown code sets
                             ' CurrentSize to Nothing.
-                            c.CurrentSize = CType(c.RegistredSizes.Item(CInt(sz.Code)), SizeStructure)
+                            c.CurrentSize = CType(c.RegisteredSizes.Item(CInt(sz.Code)), SizeStructure)
                             item.SubItems.RemoveAt(i)
                         Else
                             If TypeOf tmp Is EquationContainer Then
@@ -144,14 +144,13 @@ Public Class MathMLRenderer
         'loop in index,length
         For i = index To length + index - 1
             Dim c As EquationChar = CType(col(i), EquationChar)
-            ' Type codes match the style keys in StyleAndSizeContext: 130 function, 131 variable,
-            ' 132 and 133 Greek, 134 symbol, 136 number.
+            ' Type codes are the style keys of StyleAndSizeContext.
             Select Case c.Type
-                Case 151, 152
+                Case EquationChar.SPACE2, EquationChar.SPACE1
                     l.Add(1)
                     k.Add(MathTokenType.Space)
                     Continue For
-                Case 136
+                Case EquationChar.NUMBERSTYLE
                     ' A separator joins digits only when a digit follows it, e.g. "1,234.5" under
                     ' en-US is one 7-character token, while "3." ends at the 3.
                     Dim pos As Integer = i
@@ -159,14 +158,14 @@ Public Class MathMLRenderer
                     While i + 1 < index + length
                         'next is digit
                         Dim nextCh As EquationChar = CType(col(i + 1), EquationChar)
-                        If nextCh.Type = 136 Then
+                        If nextCh.Type = EquationChar.NUMBERSTYLE Then
                             i += 1
                         Else
                             'next is decimal,group separator and terminator after it is a digit
                             If i + 2 < index + length AndAlso _
                                 (nextCh.Symbol = Culture.NumberFormat.NumberDecimalSeparator _
                                 OrElse nextCh.Symbol = Culture.NumberFormat.NumberGroupSeparator) _
-                                AndAlso CType(col(i + 2), EquationChar).Type = 136 Then
+                                AndAlso CType(col(i + 2), EquationChar).Type = EquationChar.NUMBERSTYLE Then
                                 i += 2
                             Else
                                 Exit While
@@ -176,11 +175,11 @@ Public Class MathMLRenderer
                     l.Add(i - pos + 1)
                     k.Add(MathTokenType.Number)
                     Continue For
-                Case 132, 133
+                Case EquationChar.LCGREEKSTYLE, EquationChar.UCGREEKSTYLE
                     l.Add(1)
                     k.Add(MathTokenType.Identifier)
                     Continue For
-                Case 134
+                Case EquationChar.SYMBOLSTYLE
                     ' Letters from the symbol style become identifiers; any other symbol becomes
                     ' an operator.
                     Dim ch As Char = TextUtil.SymbCharToUnicode(c.Symbol)
@@ -191,12 +190,12 @@ Public Class MathMLRenderer
                         k.Add(MathTokenType.Operator)
                     End If
                     Continue For
-                Case 130
+                Case EquationChar.FUNCSTYLE
                     ' Consecutive letters in the function style form one name such as "sin"; a
                     ' non-letter in that style is a one-character operator.
                     If Char.IsLetter(CChar(c.Symbol)) Then
                         Dim c2 As Integer = i
-                        While i + 1 < index + length AndAlso CType(col(i + 1), EquationChar).Type = 130 AndAlso Char.IsLetter(CChar(CType(col(i + 1), EquationChar).Symbol))
+                        While i + 1 < index + length AndAlso CType(col(i + 1), EquationChar).Type = EquationChar.FUNCSTYLE AndAlso Char.IsLetter(CChar(CType(col(i + 1), EquationChar).Symbol))
                             i += 1
                         End While
                         l.Add(i - c2 + 1)
@@ -207,11 +206,11 @@ Public Class MathMLRenderer
                         k.Add(MathTokenType.Operator)
                         Continue For
                     End If
-                Case 131
+                Case EquationChar.VARSTYLE
                     l.Add(1)
                     k.Add(MathTokenType.Identifier)
                     Continue For
-                Case 139, 150
+                Case EquationChar.MATHSTYLE2, EquationChar.MATHSTYLE1
                     l.Add(1)
                     k.Add(MathTokenType.Operator)
                     Continue For
@@ -290,25 +289,25 @@ End Class
 ''' defaults while tokens are built.
 ''' </summary>
 Friend Class StyleAndSizeContext
-    Public RegistredStyles As New Hashtable()
-    Public RegistredSizes As New Hashtable()
+    Public RegisteredStyles As New Hashtable()
+    Public RegisteredSizes As New Hashtable()
     Public CurrentSize As SizeStructure
 
     Public Sub New()
-        RegistredStyles.Add(129, StyleStructure.DEFAULTTEXTSTYLE)
-        RegistredStyles.Add(130, StyleStructure.DEFAULTFUNCSTYLE)
-        RegistredStyles.Add(131, StyleStructure.DEFAULTVARSTYLE)
-        RegistredStyles.Add(132, StyleStructure.DEFAULTLCGREEKSTYLE)
-        RegistredStyles.Add(133, StyleStructure.DEFAULTUCGREEKSTYLE)
-        RegistredStyles.Add(134, StyleStructure.DEFAULTSYMBOLSTYLE)
-        RegistredStyles.Add(135, StyleStructure.DEFAULTMATRIXSTYLE)
-        RegistredStyles.Add(136, StyleStructure.DEFAULTNUMBERSTYLE)
-        RegistredStyles.Add(150, StyleStructure.DEFAULTMATHTYPESTYLE)
-        RegistredStyles.Add(139, StyleStructure.DEFAULTMATHTYPESTYLE)
-        RegistredSizes.Add(10, SizeStructure.DEFAULTFULLSIZE)
-        RegistredSizes.Add(11, SizeStructure.DEFAULTSUBSIZE)
-        RegistredSizes.Add(12, SizeStructure.DEFAULTSUBSUBSIZE)
-        RegistredSizes.Add(13, SizeStructure.DEFAULTSYMBOLSIZE)
-        RegistredSizes.Add(14, SizeStructure.DEFAULTSUBSYMBSIZE)
+        RegisteredStyles.Add(EquationChar.TEXTSTYLE, StyleStructure.DEFAULTTEXTSTYLE)
+        RegisteredStyles.Add(EquationChar.FUNCSTYLE, StyleStructure.DEFAULTFUNCSTYLE)
+        RegisteredStyles.Add(EquationChar.VARSTYLE, StyleStructure.DEFAULTVARSTYLE)
+        RegisteredStyles.Add(EquationChar.LCGREEKSTYLE, StyleStructure.DEFAULTLCGREEKSTYLE)
+        RegisteredStyles.Add(EquationChar.UCGREEKSTYLE, StyleStructure.DEFAULTUCGREEKSTYLE)
+        RegisteredStyles.Add(EquationChar.SYMBOLSTYLE, StyleStructure.DEFAULTSYMBOLSTYLE)
+        RegisteredStyles.Add(EquationChar.MATRIXSTYLE, StyleStructure.DEFAULTMATRIXSTYLE)
+        RegisteredStyles.Add(EquationChar.NUMBERSTYLE, StyleStructure.DEFAULTNUMBERSTYLE)
+        RegisteredStyles.Add(EquationChar.MATHSTYLE1, StyleStructure.DEFAULTMATHTYPESTYLE)
+        RegisteredStyles.Add(EquationChar.MATHSTYLE2, StyleStructure.DEFAULTMATHTYPESTYLE)
+        RegisteredSizes.Add(EquationSize.FULLSIZE, SizeStructure.DEFAULTFULLSIZE)
+        RegisteredSizes.Add(EquationSize.SUBSIZE, SizeStructure.DEFAULTSUBSIZE)
+        RegisteredSizes.Add(EquationSize.SUBSUBSIZE, SizeStructure.DEFAULTSUBSUBSIZE)
+        RegisteredSizes.Add(EquationSize.SYMBOLSIZE, SizeStructure.DEFAULTSYMBOLSIZE)
+        RegisteredSizes.Add(EquationSize.SUBSYMBSIZE, SizeStructure.DEFAULTSUBSYMBSIZE)
     End Sub
 End Class

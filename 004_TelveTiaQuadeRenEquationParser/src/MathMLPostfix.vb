@@ -24,9 +24,9 @@ Friend Class MathMLPostfix
         If t.Code < _suf.Length Then
             Dim s As String
             If v.Settings.NonUnicodeSuffix Then
-                s = _suf2(CType(t.Code, Integer))
+                s = _suf2(t.Code)
             Else
-                s = _suf(CType(t.Code, Integer))
+                s = _suf(t.Code)
             End If
             ' In VB a Nothing string equals "", so Nothing entries are skipped.
             If s <> "" Then

@@ -306,7 +306,7 @@ Public Class EquationReader
 
             ' Tags 10 to 14 are the EquationSize constants, and the tag itself is stored as
             ' the code.
-            Case &HA To &HE
+            Case EquationSize.FULLSIZE To EquationSize.SUBSYMBSIZE
                 Dim res As New EquationSize
                 res.Code = startByte
                 Return res
