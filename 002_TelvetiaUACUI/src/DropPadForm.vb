@@ -44,7 +44,7 @@ Public Class DropPadForm
         RaiseEvent OnPadClose(Me, EventArgs.Empty)
     End Sub
 
-    Private Sub App_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles MyBase.DragOver
+    Private Sub DropPadForm_DragOver(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles MyBase.DragOver
         ' Only file drops are accepted; any other data shows the no-drop cursor.
         If e.Data.GetDataPresent(DataFormats.FileDrop, True) Then
             e.Effect = DragDropEffects.Copy
@@ -53,12 +53,8 @@ Public Class DropPadForm
         End If
     End Sub
 
-    Private Sub App_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles MyBase.DragDrop
-        Dim drgFiles As Object
-
-        drgFiles = e.Data.GetData(DataFormats.FileDrop, True)
-
-        Dim files() As String = CType(drgFiles, String())
+    Private Sub DropPadForm_DragDrop(ByVal sender As Object, ByVal e As System.Windows.Forms.DragEventArgs) Handles MyBase.DragDrop
+        Dim files() As String = CType(e.Data.GetData(DataFormats.FileDrop, True), String())
 
         RaiseEvent OnPadAddFile(Me, files)
 

@@ -14,9 +14,7 @@ Public Class ExternalCommandForm
     ''' The chosen file replaces the whole command line; Cancel leaves it as it was.
     ''' </summary>
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
-        Dim r As DialogResult
-        r = OpenFileDialog1.ShowDialog()
-        If r = DialogResult.OK Then
+        If OpenFileDialog1.ShowDialog() = DialogResult.OK Then
             TextBox1.Text = OpenFileDialog1.FileName
         End If
     End Sub

@@ -34,11 +34,10 @@ Public Class IconHelper
 
     Public Shared Function GetIcon(ByVal file As String) As Icon
         Dim fi As New SHFILEINFO
-        Dim i As Integer
 
         ' Asks the shell for the small icon. A path the shell cannot query gets no handle, and
         ' then the no-file icon.
-        i = Win32.SHGetFileInfo(file, 0, fi, Marshal.SizeOf(fi), Win32.SHGFI_ICON Or Win32.SHGFI_SMALLICON)
+        Win32.SHGetFileInfo(file, 0, fi, Marshal.SizeOf(fi), Win32.SHGFI_ICON Or Win32.SHGFI_SMALLICON)
         If fi.hIcon = IntPtr.Zero Then Return GetNoFileIcon()
         Return System.Drawing.Icon.FromHandle(fi.hIcon)
     End Function
@@ -48,9 +47,9 @@ Public Class IconHelper
         Dim result As Icon
         ' The name is the namespace plus the file name of the embedded resource. The stream is
         ' closed only after the Icon has been built from it.
-        Dim path As System.IO.Stream = a.GetManifestResourceStream("Telvetia.UAC.UI.NoFile.ico")
-        result = New Icon(path)
-        path.Close()
+        Dim stream As System.IO.Stream = a.GetManifestResourceStream("Telvetia.UAC.UI.NoFile.ico")
+        result = New Icon(stream)
+        stream.Close()
         Return result
     End Function
 

@@ -97,15 +97,15 @@ Module StartApp
             doc.ProcessFiles(doc.Files.GetNames)
             Exit Sub
         End If
-        Dim uickApp As New App
-        uickApp.SetWorkspace(doc)
+        Dim mainForm As New App
+        mainForm.SetWorkspace(doc)
 
         Dim retry As Boolean
         ' After a failure the same App instance is shown again if the user answers Yes.
         Do
             retry = False
             Try
-                uickApp.ShowDialog()
+                mainForm.ShowDialog()
             Catch e As System.Exception
                 retry = (MessageBox.Show(Messages.getString("errAppFail", e.Message), "Error", MessageBoxButtons.YesNo) = DialogResult.Yes)
             End Try

@@ -214,30 +214,30 @@ Public Class VerbListBox
 
         Dim Line As VerbPart() = CType(ItemsParts(i), VerbPart())
 
-        Dim SelectedIdx As VerbPart = Nothing
+        Dim SelectedPart As VerbPart = Nothing
 
         ' Each part's width is subtracted until the offset falls inside a part. With widths 40 and
         ' 30, X = 55 leaves 15 inside the second part, so Pos = 1.
-        Dim x As String = CStr(e.X)
+        Dim x As Integer = e.X
         Dim Pos As Integer = 0
         Dim e1 As IEnumerator = Line.GetEnumerator
         While e1.MoveNext
             Dim p As VerbPart = CType(e1.Current, VerbPart)
             If x < p.Width Then
-                SelectedIdx = p
+                SelectedPart = p
                 Exit While
             End If
-            x = CDbl(x) - p.Width
+            x -= p.Width
             Pos += 1
         End While
 
         ' A point past the end of the text clears the selection and the action.
-        If IsNothing(SelectedIdx) Then
+        If IsNothing(SelectedPart) Then
             SetPosition(-1, -1, String.Empty)
             Exit Sub
         End If
 
-        SetPosition(i, Pos, SelectedIdx.Action)
+        SetPosition(i, Pos, SelectedPart.Action)
 
     End Sub
 

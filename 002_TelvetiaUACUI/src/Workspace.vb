@@ -148,9 +148,7 @@ Public Class Workspace
     ''' </summary>
     Public Function GetCurrentOptions() As uacPlugin.Options
         If IsNothing(PluginManager) Then Return Nothing
-        Dim id As String = PluginManager.GetInfo.Id
-        Dim Options As uacPlugin.Options = Me.PluginOptions(id)
-        Return Options
+        Return Me.PluginOptions(PluginManager.GetInfo.Id)
     End Function
 
     Public Function Save() As Boolean
