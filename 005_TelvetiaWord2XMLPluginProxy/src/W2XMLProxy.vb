@@ -156,7 +156,7 @@ Public Class W2XmlProxy
     Public Sub New()
         Dim localKey As RegistryKey = _
                Registry.LocalMachine.OpenSubKey( _
-                   "SOFTWARE\TelveTia\Universal Application Console\Extensions", False)
+                   Telvetia.UAC.Plugin.UAC.AppRoot & "\Extensions", False)
 
         Dim pluginPath As String
         pluginPath = CStr(localKey.GetValue("UAC.Word2XML"))

@@ -51,7 +51,6 @@ Public Class WordXMLOptionsData
         If m <> ListMode.Custom Then
             Dim t As Type = Me.GetType()
             Dim fields As System.Collections.IEnumerator = t.GetFields().GetEnumerator()
-            Dim newMode As ListMode = ListMode.AllInfo Or ListMode.AllInfoButStyles or ListMode.MinInfoAddProp or ListMode.MinInfo
             While fields.MoveNext()
                 Dim fi As System.Reflection.FieldInfo = DirectCast(fields.Current, System.Reflection.FieldInfo)
                 Dim attrs As Object() = fi.GetCustomAttributes(GetType(IncludeInListAttribute), False)

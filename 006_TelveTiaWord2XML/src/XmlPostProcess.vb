@@ -15,14 +15,14 @@ Public Class XmlPostProcess
     '           escaping magic characters if necessary.
     Public Overloads Shared Function RemoveCDATAAttrs(ByVal doc As XmlDocument) As Boolean
         Dim nsmgr As New XmlNamespaceManager(doc.NameTable)
-        nsmgr.AddNamespace("w2x", "urn:schemas-telvetia-com:word-to-xml:extensions")
+        nsmgr.AddNamespace("w2x", Namespaces.xmlns_ext)
         ' This matches marked elements at any depth in document order, so an outer element comes
         ' before the elements nested inside it.
         Dim cdataNodes As XmlNodeList = doc.SelectNodes("//*[attribute::w2x:cdata]", nsmgr)
         If cdataNodes.Count > 0 Then
             Dim element As XmlElement
             For Each element In cdataNodes
-                Dim attr As XmlAttribute = element.GetAttributeNode("cdata", "urn:schemas-telvetia-com:word-to-xml:extensions")
+                Dim attr As XmlAttribute = element.GetAttributeNode("cdata", Namespaces.xmlns_ext)
                 ' The value is read before the attribute node is removed.
                 Dim cData As String = attr.Value
                 element.RemoveAttributeNode(attr)
@@ -72,7 +72,7 @@ Public Class XmlPostProcess
                                     ' Nested elements that carry their own cdata attribute are not
                                     ' descended into. They are converted when the outer loop
                                     ' reaches their own entry.
-                                    If CType(childNode, XmlElement).GetAttributeNode("cdata", "urn:schemas-telvetia-com:word-to-xml:extensions") Is Nothing Then
+                                    If CType(childNode, XmlElement).GetAttributeNode("cdata", Namespaces.xmlns_ext) Is Nothing Then
                                         allTextNodeQueue.Enqueue(childNode)
                                     End If
                             End Select
@@ -107,7 +107,7 @@ Public Class XmlPostProcess
         Return False
     End Function
 
-    Private Shared Function GetXHtml2HtmlTransfrom() As XslTransform
+    Private Shared Function GetXHtml2HtmlTransform() As XslTransform
         ' Static keeps one loaded transform for the life of the process.
         Static transform As XslTransform
         If IsNothing(transform) Then
@@ -143,7 +143,7 @@ Public Class XmlPostProcess
         ' text still parse.
         doc.LoadXml("<body>" & s & "</body>")
         Dim sw As New StringWriter()
-        GetXHtml2HtmlTransfrom().Transform(doc, Nothing, sw, Nothing)
+        GetXHtml2HtmlTransform().Transform(doc, Nothing, sw, Nothing)
         sw.Close()
         Dim html As String = sw.ToString()
         ' This keeps what lies between the wrapper's tags. For "<body><p>a</p></body>", inner is 6
