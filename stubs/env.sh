@@ -8,11 +8,11 @@ export MONO_IOMAP=all
 export LD_LIBRARY_PATH="$top/stubs/shell32${LD_LIBRARY_PATH:+:$LD_LIBRARY_PATH}"
 export PATH="$top/stubs/path:$PATH"
 export COMSPEC="$top/stubs/path/cmd"
-UAC_BIN="$top/002_TelvetiaUACUI/src/bin/Debug"
+UAC_BIN="$top/src/Telvetia.UAC.UI/bin/Debug"
 # UAC.AppStart runs "<bin>\UniversalConsole.exe"; Mono takes the folder before the backslash as the
 # program's own, so the console's assemblies are also found through MONO_PATH.
 export MONO_PATH="$UAC_BIN${MONO_PATH:+:$MONO_PATH}"
 mono "$top/stubs/Installer/bin/Debug/Installer.exe" "$UAC_BIN" \
-  "UAC.Replace=$top/003_TelvetiaUACReplace/src/bin/Debug/Telvetia.UAC.Replace.dll" \
-  "UAC.Word2XML=$top/006_TelveTiaWord2XML/src/bin/Debug/TelveTiaWord2XML.exe" \
+  "UAC.Replace=$top/src/Telvetia.UAC.Replace/bin/Debug/Telvetia.UAC.Replace.dll" \
+  "UAC.Word2XML=$top/src/TelveTia.Word2XML/bin/Debug/TelveTiaWord2XML.exe" \
   "$top/stubs/InternetExplorer/bin/Debug/InternetExplorer.dll" "$top/stubs/Word/bin/Debug/Word.dll" >/dev/null
