@@ -652,12 +652,12 @@ Friend Class MathMLTemplate
             h = parent.OwnerDocument.CreateElement("mover", "http://www.w3.org/1998/Math/MathML")
             h.SetAttribute("accent", "true")
             hm = parent.OwnerDocument.CreateElement("mover", "http://www.w3.org/1998/Math/MathML")
-            ms = ChrW(&HF612) ' Private Unicode character.
+            ms = Constants.OverBrace
         Else
             h = parent.OwnerDocument.CreateElement("munder", "http://www.w3.org/1998/Math/MathML")
             h.SetAttribute("accentunder", "true")
             hm = parent.OwnerDocument.CreateElement("munder", "http://www.w3.org/1998/Math/MathML")
-            ms = ChrW(&HF613) ' Private Unicode character.
+            ms = Constants.UnderBrace
         End If
 
         h.AppendChild(hm)
